@@ -77,7 +77,7 @@ Public Class Reports_report_SaleQRPayment
     Dim dtLangData As DataTable
 
     ''' <summary>
-    ''' Page texts are always read from this column, whatever the session language is.
+    ''' The column of the session language that page texts are read from, set by SetLangaugeDataTable.
     ''' </summary>
     Dim strLangColumnName As String = "Lang2"
     Dim FormatObject As New POSMySQL.POSControl.FormatClass
@@ -188,6 +188,7 @@ Public Class Reports_report_SaleQRPayment
 
         If Session("LangID") Is Nothing Then Session("LangID") = 1
         strColumnNo = "lang" & Session("LangID").ToString
+        strLangColumnName = strColumnNo
         dtLangData = BackOfficeReport.GetLanguageDataTable(path, fileName, langGroupID, 1)
     End Sub
 
