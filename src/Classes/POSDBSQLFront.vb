@@ -8,12 +8,9 @@ Namespace POSDBSQLFront
         ''' The culture name stored for the language, such as "en-US".
         ''' </summary>
         Public Shared Function GetCultureStringFromLanguage(ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal langID As Integer) As String
-            Dim dtLang As New DataTable
-            Dim cmd As New MySqlCommand("SELECT CultureString FROM Languages WHERE LangID = @LangID", objCnn)
-            cmd.Parameters.AddWithValue("@LangID", langID)
-            Dim adapter As New MySqlDataAdapter(cmd)
-            adapter.Fill(dtLang)
-            Return dtLang.Rows(0)("CultureString")
+            Dim FormatObject As New POSMySQL.POSControl.FormatClass
+            Call New POSMySQL.POSControl.UtilityFunction().FormatParam(FormatObject, langID, objCnn)
+            Return FormatObject.CultureString
         End Function
 
         ''' <summary>
