@@ -14,9 +14,9 @@ Public Class PageClient
 
     ''' <summary>
     ''' Writes the test rows (QR and cash payments in two shops, sales of this year and the last)
-    ''' and the shop layout setting, then opens the page.
+    ''' and the shop layout setting, runs any extra SQL, then opens the page.
     ''' </summary>
-    Public Sub New(ByVal displayShopByMasterShop As Integer, Optional ByVal query As String = "")
+    Public Sub New(ByVal displayShopByMasterShop As Integer, Optional ByVal query As String = "", Optional ByVal extraSql As String = "")
         Dim y As Integer = Date.Today.Year
         Using cnn As New MySqlConnection("Server=127.0.0.1;Database=posbackoffice;Uid=posweb;Pwd=posweb;SslMode=None")
             cnn.Open()
@@ -28,7 +28,7 @@ Public Class PageClient
                 "INSERT INTO OrderTransaction VALUES (1, 11, 'A-001', @Y0305 + INTERVAL 10 HOUR), (2, 11, 'A-002', @Y0305 + INTERVAL 86399 SECOND)," & _
                 " (3, 11, 'A-003', @Y0305 + INTERVAL 1 DAY), (1, 12, 'B-001', @Y0305 + INTERVAL 12 HOUR), (4, 11, 'A-004', @Y0305 - INTERVAL 5 DAY)," & _
                 " (5, 11, 'A-005', @Y0101), (6, 11, 'A-006', @Y0101 - INTERVAL 1 HOUR);" & _
-                "INSERT INTO PayDetail VALUES (1, 11, 5, 100.50), (2, 11, 6, 20), (2, 11, 1, 5), (3, 11, 5, 7), (1, 12, 5, 50), (4, 11, 5, 3), (5, 11, 5, 1), (6, 11, 5, 9);", cnn)
+                "INSERT INTO PayDetail VALUES (1, 11, 5, 100.50), (2, 11, 6, 20), (2, 11, 1, 5), (3, 11, 5, 7), (1, 12, 5, 50), (4, 11, 5, 3), (5, 11, 5, 1), (6, 11, 5, 9);" & extraSql, cnn)
             cmd.Parameters.AddWithValue("@Setting", displayShopByMasterShop)
             cmd.Parameters.AddWithValue("@Y0305", New Date(y, 3, 5))
             cmd.Parameters.AddWithValue("@Y0101", New Date(y, 1, 1))

@@ -28,6 +28,10 @@ Public Class SaleQRPaymentTests
                        "<option value=""11"">Shop A</option>\s*<option value=""12"">Shop B</option>\s*<option value=""21"">Shop C</option>\s*</select>", page.Html)
         Assert.DoesNotContain("id=""chklShopInfo""", page.Html)
         Assert.Equal("5:PromptPay,6:", page.Boxes("chklQRPaymentType", True))
+
+        ' A staff role with no shops gets the all-shops item alone, and selected.
+        page = New PageClient(0, "", "DELETE FROM StaffRoleAccess;")
+        Assert.Matches("<select name=""cboShopInfo""[^>]*>\s*<option selected=""selected"" value=""0"">----- All Shops -----</option>\s*</select>", page.Html)
     End Sub
 
     <Fact>

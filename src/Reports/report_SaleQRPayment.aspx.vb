@@ -347,7 +347,7 @@ Public Class Reports_report_SaleQRPayment
         Next i
 
         If dtShopType.Rows.Count = 0 Then
-            cboShopInfo.SelectedIndex = 1
+            cboShopInfo.SelectedIndex = 0
         Else
             cboShopInfo.SelectedIndex = 0
         End If
