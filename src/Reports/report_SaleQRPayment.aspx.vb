@@ -346,11 +346,7 @@ Public Class Reports_report_SaleQRPayment
             cboShopInfo.Items.Add(itm)
         Next i
 
-        If dtShopType.Rows.Count = 0 Then
-            cboShopInfo.SelectedIndex = 0
-        Else
-            cboShopInfo.SelectedIndex = 0
-        End If
+        cboShopInfo.SelectedIndex = 0
 
 
     End Sub
