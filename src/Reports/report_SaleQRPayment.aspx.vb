@@ -410,10 +410,8 @@ Public Class Reports_report_SaleQRPayment
     Protected Sub cmdDisplayReport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdDisplayReport.Click
         Dim strSelShopID, strSelShopName As String
         Dim bolSelAllShop, bolSelMultipleShop As Boolean
-        Dim objUtil As POSMySQL.POSControl.UtilityFunction = New UtilityFunction()
         'Check upper stream date/time settings
-        Dim dtFormat As DataTable = objUtil.FormatParam(FormatObject, langID, objCnn)
-        Dim fmtProvider As CultureInfo = New System.Globalization.CultureInfo(FormatObject.CultureString)
+        Util.FormatParam(FormatObject, langID, objCnn)
 
         ' Cleared first, so an exit on an invalid date leaves nothing for the export to send.
         Session("ReportResult") = ""
@@ -528,7 +526,6 @@ Public Class Reports_report_SaleQRPayment
         Dim objBackOfficeReport As New BackOfficeReport
 
         Dim langPath As String = Util.GetLangPath(Request.PhysicalApplicationPath)
-        Dim RptStr As String = ""
         Dim dtTime As DateTime
 
         ' EndDate here is already past the last day covered, as built above.
