@@ -183,12 +183,10 @@ Public Class Reports_report_SaleQRPayment
         Dim path As String = Request.PhysicalApplicationPath
         Dim fileName As String = "Language01.xml"
         Dim langGroupID As Integer = 211
-        Dim strColumnNo As String
 
 
         If Session("LangID") Is Nothing Then Session("LangID") = 1
-        strColumnNo = "lang" & Session("LangID").ToString
-        strLangColumnName = strColumnNo
+        strLangColumnName = "lang" & Session("LangID").ToString
         dtLangData = BackOfficeReport.GetLanguageDataTable(path, fileName, langGroupID, 1)
     End Sub
 
@@ -532,14 +530,13 @@ Public Class Reports_report_SaleQRPayment
         ResultData.InnerHtml = objBackOfficeReport.SaleByQRPaymentReport(objCnn, BackOfficeSettingSQL.BackOfficeSettingWebUtil.GrayBGColor(), BackOfficeSettingSQL.BackOfficeSettingWebUtil.AdminBGColor(), _
                                                        CInt(Session("LangID")), FromDate, EndDate, strSelShopID, strSelectedQRPaymentTypeID, SelDisplayBy, langPath, CInt(Session("StaffRole")))
 
-        Dim strLang As String = "lang" & Session("LangID").ToString
         ' The report time comes from the database server, not the web server clock.
         dtTime = POSDBSQLFront.POSUtilSQL.GetServerCurrentDateTime(objDB, objCnn)
 
         ' FormatObject was filled by FormatParam at the start of the handler. Row 2 of
         ' dtLangDefault, in the column for the session language, holds the caption shown before
         ' the time.
-        CreateReportDate.InnerHtml = dtLangDefault.Rows(2)(strLang) & " " & dtTime.ToString(FormatObject.FullDateTimeFormat, displayInvc)
+        CreateReportDate.InnerHtml = dtLangDefault.Rows(2)(strLangColumnName) & " " & dtTime.ToString(FormatObject.FullDateTimeFormat, displayInvc)
 
         ' The export sends this stored HTML, so it always holds the result of the last successful
         ' View, not the current selections.
